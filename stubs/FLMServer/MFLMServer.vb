@@ -13,16 +13,11 @@ Public Module MFLMServer
         Dim listener As New TcpListener(IPAddress.Loopback, CInt(args(0)))
         listener.Start()
         Console.WriteLine("Licence server stand-in listening on 127.0.0.1:" & args(0))
-        Serve(listener)
-    End Sub
-
-    ' Answers each connection in turn with the stand-in's answers, until the listener is stopped.
-    Public Sub Serve(ByVal listener As TcpListener)
         Serve(listener, AddressOf Answer)
     End Sub
 
     ' Answers each connection in turn with what answerFor gives for its message, encrypted;
-    ' where it gives Nothing, the connection is closed unanswered.
+    ' where it gives Nothing, the connection is closed unanswered. It ends when the listener is stopped.
     Public Sub Serve(ByVal listener As TcpListener, ByVal answerFor As Func(Of XmlDocument, String))
         Do
             Dim client As TcpClient
@@ -48,7 +43,7 @@ Public Module MFLMServer
     End Sub
 
     ' Reads one encrypted message: the bytes that come until they decrypt to an XML document.
-    Public Function ReadMessage(ByVal stream As NetworkStream) As XmlDocument
+    Private Function ReadMessage(ByVal stream As NetworkStream) As XmlDocument
         Dim Buffer As Byte() = New Byte(1023) {}
         Dim strMessage As String = ""
         stream.ReadTimeout = 5000
