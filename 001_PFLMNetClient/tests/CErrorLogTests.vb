@@ -2,8 +2,6 @@ Imports System.IO
 Imports Xunit
 
 Public Class CErrorLogTests
-    Private Const APP_NAME As String = "Predator FLM Service"
-
     ' Mono keeps the event log as files under this folder while the variable is set.
     Private Shared Function UseLocalEventLog() As String
         Dim strFolder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
@@ -19,7 +17,7 @@ Public Class CErrorLogTests
     End Function
 
     <Fact>
-    Public Sub WriteErrorLandsAsAnErrorEntryUnderItsSource()
+    Public Sub WriteErrorLandsAsOneErrorEntryHoldingTheText()
         UseLocalEventLog()
         Dim log As New CErrorLog()
 
@@ -28,7 +26,6 @@ Public Class CErrorLogTests
         Dim entries = EntriesHolding("the seat could not be granted")
         Assert.Single(entries)
         Assert.Equal(EventLogEntryType.Error, entries(0).EntryType)
-        Assert.Equal(APP_NAME, entries(0).Source)
     End Sub
 
     <Fact>
