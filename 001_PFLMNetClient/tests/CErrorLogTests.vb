@@ -3,12 +3,11 @@ Imports Xunit
 
 Public Class CErrorLogTests
     ' Mono keeps the event log as files under this folder while the variable is set.
-    Private Shared Function UseLocalEventLog() As String
+    Private Shared Sub UseLocalEventLog()
         Dim strFolder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
         Directory.CreateDirectory(strFolder)
         Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & strFolder)
-        Return strFolder
-    End Function
+    End Sub
 
     Private Shared Function EntriesHolding(ByVal strText As String) As List(Of EventLogEntry)
         If Not EventLog.Exists("Application") Then Return New List(Of EventLogEntry)

@@ -71,6 +71,7 @@ Public Module MFLMServer
 
         Select Case xmlUtil.DetermineMessageType(Doc)
             Case PMsgType.PMSG_HELLO
+                ' Not ParseHelloMessage: it admits only a fixed passkey that the client's own initial one is not.
                 Dim HelloMsgRes As New CHelloMessageResponse
                 HelloMsgRes.OldPasskey = Doc.GetElementsByTagName("Passkey")(0).InnerText
                 HelloMsgRes.NewPasskey = Guid.NewGuid().ToString()
