@@ -22,7 +22,7 @@ Class CEncrypt
         Dim RC2Encryptor As ICryptoTransform = RC2.CreateEncryptor
 
         ' Encrypt data.
-        PlainText = System.Text.ASCIIEncoding.ASCII.GetBytes(stringToEncrypt)
+        PlainText = System.Text.Encoding.UTF8.GetBytes(stringToEncrypt)
         EncryptedMaterial = RC2Encryptor.TransformFinalBlock(PlainText, 0, PlainText.Length)
 
         EncryptEnhancedSHA1RC2 = Convert.ToBase64String(EncryptedMaterial)
@@ -50,7 +50,7 @@ Class CEncrypt
 
         ' Decrypt the data.
         DecryptedMaterial = RC2Decryptor.TransformFinalBlock(PlainText, 0, PlainText.Length)
-        DecryptEnhancedSHA1RC2 = System.Text.ASCIIEncoding.ASCII.GetString(DecryptedMaterial)
+        DecryptEnhancedSHA1RC2 = System.Text.Encoding.UTF8.GetString(DecryptedMaterial)
 
         ' Clean up.
         RC2.Clear()
@@ -76,7 +76,7 @@ Class CEncrypt
         Dim TripleDESEncryptor As ICryptoTransform = TripleDES.CreateEncryptor
 
         ' Encrypt data.
-        PlainText = System.Text.ASCIIEncoding.ASCII.GetBytes(stringToEncrypt)
+        PlainText = System.Text.Encoding.UTF8.GetBytes(stringToEncrypt)
         EncryptedMaterial = TripleDESEncryptor.TransformFinalBlock(PlainText, 0, PlainText.Length)
 
         EncryptEnhancedMD53DES = Convert.ToBase64String(EncryptedMaterial)
@@ -107,7 +107,7 @@ Class CEncrypt
 
         ' Decrypt the data.
         DecryptedMaterial = TripleDESDecryptor.TransformFinalBlock(PlainText, 0, PlainText.Length)
-        DecryptEnhancedMD53DES = System.Text.ASCIIEncoding.ASCII.GetString(DecryptedMaterial)
+        DecryptEnhancedMD53DES = System.Text.Encoding.UTF8.GetString(DecryptedMaterial)
 
         ' Clean up.
         TripleDES.Clear()

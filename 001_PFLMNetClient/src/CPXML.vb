@@ -910,7 +910,7 @@ Friend Class CPXML
                     End Select
                 End If
             End While
-            Return False
+            Return True
         Catch exc As Exception
             Return False
         End Try
@@ -948,6 +948,7 @@ Friend Class CPXML
             If oStream Is Nothing Then
                 lErrorCode = 5
                 m_strValidationErrors = "Unable to locate XSD resources"
+                strError = m_strValidationErrors
                 Return False
             End If
 
@@ -979,6 +980,9 @@ Friend Class CPXML
             lErrorCode = 5
             strError = exc.ToString()
             Return False
+        Finally
+            If oStream IsNot Nothing Then oStream.Close()
+            If oReader IsNot Nothing Then oReader.Close()
         End Try
     End Function
 
