@@ -52,12 +52,12 @@ Public Class CPFLMNetClient
                                      As Boolean
 
         ' Initialize the error information
-        lErrorCode = 0
+        lErrorCode = PErrorType.PERROR_SUCCESS
         strError = "The license was retrieved successfully"
 
         ' Check if we already have a license
         If m_bHasValidLicense = True Then
-            lErrorCode = 2
+            lErrorCode = PErrorType.PERROR_LICENSE_ALREADY_EXISTS
             strError = "A license has already been granted for this product on this PC."
             SendHelloMessage = False
             Exit Function
@@ -157,7 +157,7 @@ Public Class CPFLMNetClient
                         ' We have reached the timeout set by the client
                         bDone = False
 
-                        lErrorCode = 4
+                        lErrorCode = PErrorType.PERROR_TIMEOUT
                         strError = "The CPFLMNetClient object timed out while waiting for a response from the server."
 
                         ' Close everything.
@@ -187,7 +187,7 @@ Public Class CPFLMNetClient
             MsgType = xmlUtil.DetermineMessageType(Doc)
             If MsgType <> PMsgType.PMSG_HELLO_RESPONSE Then
                 ' Invalid message received
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid response."
                 SendHelloMessage = False
                 Exit Function
@@ -203,7 +203,7 @@ Public Class CPFLMNetClient
             ' Parse the Response into a valid Hello Response Object
             If xmlUtil.ParseHelloMessageResponse(Doc, HelloMsgRes) = False Then
                 ' Invalid message received
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid response."
                 SendHelloMessage = False
                 Exit Function
@@ -216,14 +216,14 @@ Public Class CPFLMNetClient
             ' Check if the Old Passkey from the Response matches
             If m_strPasskey <> strOldPasskey Then
                 ' Invalid message received
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid response."
                 SendHelloMessage = False
                 Exit Function
             End If
 
             ' Process of sending the Hello message was a success. 
-            lErrorCode = 0
+            lErrorCode = PErrorType.PERROR_SUCCESS
             strError = ""
             m_strPasskey = strPasskey
 
@@ -231,7 +231,7 @@ Public Class CPFLMNetClient
             Exit Function
 
         Catch ex As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = ex.ToString
             ' Close everything.
             If (stream Is Nothing = Nothing) Then
@@ -259,7 +259,7 @@ Public Class CPFLMNetClient
 
         ' Verify we do not already have a license
         If m_bHasValidLicense = True Then
-            lErrorCode = 2
+            lErrorCode = PErrorType.PERROR_LICENSE_ALREADY_EXISTS
             strError = "A license has already been granted for this product on this PC."
             SendLicenseRequestMessage = False
             Exit Function
@@ -365,7 +365,7 @@ Public Class CPFLMNetClient
                     If DateDiff(DateInterval.Second, started, Now) > m_lTimeout Then
 
                         bDone = False
-                        lErrorCode = 4
+                        lErrorCode = PErrorType.PERROR_TIMEOUT
                         strError = "The CPFLMNetClient object timed out while waiting for a response from the server."
 
                         ' Close everything.
@@ -393,7 +393,7 @@ Public Class CPFLMNetClient
             MsgType = xmlUtil.DetermineMessageType(XmlDoc)
             If MsgType <> PMsgType.PMSG_LICENSE_REQUEST_RESPONSE Then
                 ' Invalid message received
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid response."
                 SendLicenseRequestMessage = False
                 Exit Function
@@ -407,7 +407,7 @@ Public Class CPFLMNetClient
 
             If xmlUtil.ParseLicenseRequestResponse(XmlDoc, LicenseRequestResponse) = False Then
                 ' Invalid message received
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid response."
                 SendLicenseRequestMessage = False
                 Exit Function
@@ -422,7 +422,7 @@ Public Class CPFLMNetClient
             strHandle = LicenseRequestResponse.Handle
 
             ' If our error code is any value other than 0, return with an error
-            If lErrorCode <> 0 Then
+            If lErrorCode <> PErrorType.PERROR_SUCCESS Then
                 m_bHasValidLicense = False
                 SendLicenseRequestMessage = False
                 Exit Function
@@ -431,14 +431,14 @@ Public Class CPFLMNetClient
             ' Check if the Old Passkey from the Response matches
             If m_strPasskey <> strOldPasskey Then
                 ' Invalid message received
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid response."
                 SendLicenseRequestMessage = False
                 Exit Function
             End If
 
             ' License was successfully retrieved
-            lErrorCode = 0
+            lErrorCode = PErrorType.PERROR_SUCCESS
             strError = ""
 
             m_strPasskey = strNewPasskey
@@ -451,7 +451,7 @@ Public Class CPFLMNetClient
             Exit Function
 
         Catch ex
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = ex.ToString
             m_bHasValidLicense = False
 
@@ -474,7 +474,7 @@ Public Class CPFLMNetClient
                                           As Boolean
 
         If m_bHasValidLicense = False Then
-            lErrorCode = 3
+            lErrorCode = PErrorType.PERROR_NO_LICENSE_EXISTS
             strError = "No license has been granted for this product on this PC for hbm."
             SendHeartbeatMessage = False
             Exit Function
@@ -576,7 +576,7 @@ Public Class CPFLMNetClient
                     If DateDiff(DateInterval.Second, started, Now) > m_lTimeout Then
 
                         bDone = False
-                        lErrorCode = 4
+                        lErrorCode = PErrorType.PERROR_TIMEOUT
                         strError = "The CPFLMNetClient object timed out while waiting for a response from the server."
 
                         ' Close everything.
@@ -596,7 +596,7 @@ Public Class CPFLMNetClient
 
             ' Verify the server responded
             If bytes = 0 Then
-                lErrorCode = 4
+                lErrorCode = PErrorType.PERROR_TIMEOUT
                 strError = "The server did not respond to this request."
                 SendHeartbeatMessage = False
                 Exit Function
@@ -615,7 +615,7 @@ Public Class CPFLMNetClient
             MsgType = xmlUtil.DetermineMessageType(XmlDoc)
             If MsgType <> PMsgType.PMSG_HEARTBEAT_RESPONSE Then
                 ' Invalid message received
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not a valid heartbeat response."
                 SendHeartbeatMessage = False
                 Exit Function
@@ -624,7 +624,7 @@ Public Class CPFLMNetClient
             HeartbeatMessageRes = New CHeartbeatMessageResponse
 
             If xmlUtil.ValidateXMLConformsToSchema(XmlDoc, "PHeartbeatMsgResponseSchema.xsd", lErrorCode, strError) = False Then
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server did not conform to a heartbeat response."
                 SendHeartbeatMessage = False
                 Exit Function
@@ -633,7 +633,7 @@ Public Class CPFLMNetClient
 
             If xmlUtil.ParseHeartbeatMessageResponse(XmlDoc, HeartbeatMessageRes) = False Then
                 ' Invalid message received
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was not parsable."
                 SendHeartbeatMessage = False
                 Exit Function
@@ -646,7 +646,7 @@ Public Class CPFLMNetClient
 
             If lValidationCode = 0 Then
                 ' We have not validated correctly
-                lErrorCode = 3
+                lErrorCode = PErrorType.PERROR_NO_LICENSE_EXISTS
                 strError = "The validation from the server response is incorrect."
                 SendHeartbeatMessage = False
                 Exit Function
@@ -654,14 +654,14 @@ Public Class CPFLMNetClient
 
             If m_strPasskey <> strOldPasskey Then
                 ' Passkey is not the same
-                lErrorCode = 6
+                lErrorCode = PErrorType.PERROR_INVALID_MESSAGE
                 strError = "The response from the server was from a different request."
                 SendHeartbeatMessage = False
                 Exit Function
             End If
 
             ' Heartbeat message sent successfully
-            lErrorCode = 0
+            lErrorCode = PErrorType.PERROR_SUCCESS
             strError = ""
 
             m_strPasskey = strPasskey
@@ -670,7 +670,7 @@ Public Class CPFLMNetClient
             Exit Function
 
         Catch ex
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = ex.ToString
             ' Close everything.
             If (stream Is Nothing = Nothing) Then
@@ -691,7 +691,7 @@ Public Class CPFLMNetClient
 
         ' Verify we have a license to release
         If m_bHasValidLicense = False Then
-            lErrorCode = 3
+            lErrorCode = PErrorType.PERROR_NO_LICENSE_EXISTS
             strError = "No license has been granted for this product on this PC."
 
             SendLicenseReleaseMessage = False
@@ -753,7 +753,7 @@ Public Class CPFLMNetClient
             stream.Close()
             tcpClient.Close()
 
-            lErrorCode = 0
+            lErrorCode = PErrorType.PERROR_SUCCESS
             strError = ""
 
             ' Release our license
@@ -766,7 +766,7 @@ Public Class CPFLMNetClient
             Exit Function
 
         Catch ex
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = ex.ToString
             m_bHasValidLicense = False
 

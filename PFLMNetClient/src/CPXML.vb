@@ -946,7 +946,7 @@ Friend Class CPXML
             oStream = oAssembly.GetManifestResourceStream(strResourceName)
 
             If oStream Is Nothing Then
-                lErrorCode = 5
+                lErrorCode = PErrorType.PERROR_COULD_NOT_VALIDATE_SCHEMA
                 m_strValidationErrors = "Unable to locate XSD resources"
                 strError = m_strValidationErrors
                 Return False
@@ -967,17 +967,17 @@ Friend Class CPXML
             oReader = Nothing
 
             If m_strValidationErrors = "" Then
-                lErrorCode = 0
+                lErrorCode = PErrorType.PERROR_SUCCESS
                 strError = "Success"
                 Return True
             Else
-                lErrorCode = 5
+                lErrorCode = PErrorType.PERROR_COULD_NOT_VALIDATE_SCHEMA
                 strError = m_strValidationErrors
                 Return False
             End If
 
         Catch exc As Exception
-            lErrorCode = 5
+            lErrorCode = PErrorType.PERROR_COULD_NOT_VALIDATE_SCHEMA
             strError = exc.ToString()
             Return False
         Finally
@@ -1098,7 +1098,7 @@ Friend Class CPXML
                 End If
             End While
         Catch exc As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = exc.ToString()
             Return False
         End Try
@@ -1118,11 +1118,11 @@ Friend Class CPXML
         Try
             oEncrypt = New CEncrypt
             strOutXML = oEncrypt.DecryptEnhancedMD53DES(strInXML)
-            lErrorCode = 0
+            lErrorCode = PErrorType.PERROR_SUCCESS
             strError = "Success"
             Return True
         Catch exc As Exception
-            lErrorCode = 7
+            lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = exc.ToString
             Return False
         End Try
