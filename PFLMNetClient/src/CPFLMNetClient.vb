@@ -73,7 +73,6 @@ Public Class CPFLMNetClient
         Dim strOldPasskey As String
         Dim strXmlResults As String
         Dim strXMLInput As String
-        Dim strCurrentDir As String
 
         Dim bDone As Boolean
         Dim started As DateTime
@@ -181,8 +180,6 @@ Public Class CPFLMNetClient
             Dim Doc As New XmlDocument
             Doc.LoadXml(strXMLInput)
 
-            strCurrentDir = AppDomain.CurrentDomain.SetupInformation.ApplicationBase
-
             ' Get the type of the response message from the server
             MsgType = xmlUtil.DetermineMessageType(Doc)
             If MsgType <> PMsgType.PMSG_HELLO_RESPONSE Then
@@ -234,11 +231,11 @@ Public Class CPFLMNetClient
             lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = ex.ToString
             ' Close everything.
-            If (stream Is Nothing = Nothing) Then
+            If stream IsNot Nothing Then
                 stream.Close()
             End If
 
-            If (tcpClient Is Nothing = Nothing) Then
+            If tcpClient IsNot Nothing Then
                 tcpClient.Close()
             End If
 
@@ -286,7 +283,6 @@ Public Class CPFLMNetClient
         Dim strNewPasskey As String
         Dim strXmlResults As String
         Dim strXMLInput As String
-        Dim strCurrentDir As String
 
         Dim MsgType As PMsgType
 
@@ -387,8 +383,6 @@ Public Class CPFLMNetClient
 
             XmlDoc = New XmlDocument
             XmlDoc.LoadXml(strXMLInput)
-
-            strCurrentDir = AppDomain.CurrentDomain.SetupInformation.ApplicationBase
             ' Get the type of the response message from the server
             MsgType = xmlUtil.DetermineMessageType(XmlDoc)
             If MsgType <> PMsgType.PMSG_LICENSE_REQUEST_RESPONSE Then
@@ -456,11 +450,11 @@ Public Class CPFLMNetClient
             m_bHasValidLicense = False
 
             ' Close everything.
-            If (stream Is Nothing = Nothing) Then
+            If stream IsNot Nothing Then
                 stream.Close()
             End If
 
-            If (tcpClient Is Nothing = Nothing) Then
+            If tcpClient IsNot Nothing Then
                 tcpClient.Close()
             End If
             SendLicenseRequestMessage = False
@@ -499,7 +493,6 @@ Public Class CPFLMNetClient
         Dim strPasskey As String
         Dim strXmlResults As String
         Dim strXMLInput As String
-        Dim strCurrentDir As String
         Dim MsgType As PMsgType
         Dim lValidationCode As Long
         Dim bDone As Boolean
@@ -609,8 +602,6 @@ Public Class CPFLMNetClient
             XmlDoc = New XmlDocument
             XmlDoc.LoadXml(strXMLInput)
 
-            strCurrentDir = AppDomain.CurrentDomain.SetupInformation.ApplicationBase
-
             ' Get the type of the response message from the server
             MsgType = xmlUtil.DetermineMessageType(XmlDoc)
             If MsgType <> PMsgType.PMSG_HEARTBEAT_RESPONSE Then
@@ -673,11 +664,11 @@ Public Class CPFLMNetClient
             lErrorCode = PErrorType.PERROR_WINDOWS_ERROR
             strError = ex.ToString
             ' Close everything.
-            If (stream Is Nothing = Nothing) Then
+            If stream IsNot Nothing Then
                 stream.Close()
             End If
 
-            If (tcpClient Is Nothing = Nothing) Then
+            If tcpClient IsNot Nothing Then
                 tcpClient.Close()
             End If
             SendHeartbeatMessage = False
@@ -771,11 +762,11 @@ Public Class CPFLMNetClient
             m_bHasValidLicense = False
 
             ' Close everything.
-            If (stream Is Nothing = Nothing) Then
+            If stream IsNot Nothing Then
                 stream.Close()
             End If
 
-            If (tcpClient Is Nothing = Nothing) Then
+            If tcpClient IsNot Nothing Then
                 tcpClient.Close()
             End If
 
