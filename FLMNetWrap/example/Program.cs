@@ -16,17 +16,17 @@ internal static class Program
         }
 
         CMCPFLMNetClient wrapper;
-        Module.dy((k*) &wrapper, new CPFLMNetClient(args[0], long.Parse(args[1]), 10));
+        Module.GCRootCPFLMNetClient_Construct((GCRootCPFLMNetClient*) &wrapper, new CPFLMNetClient(args[0], long.Parse(args[1]), 10));
 
         long code = 0;
         string text = "";
-        bool result = Module.ec((k*) &wrapper).SendHelloMessage(ref code, ref text);
+        bool result = Module.GCRootCPFLMNetClient_Dereference((GCRootCPFLMNetClient*) &wrapper).SendHelloMessage(ref code, ref text);
         Console.WriteLine($"Hello: {result} (code {code}) {text}");
-        result = Module.ec((k*) &wrapper).SendLicenseRequestMessage(args[2], args[3], Environment.MachineName,
+        result = Module.GCRootCPFLMNetClient_Dereference((GCRootCPFLMNetClient*) &wrapper).SendLicenseRequestMessage(args[2], args[3], Environment.MachineName,
                                                                     Environment.UserName, ref code, ref text);
         Console.WriteLine($"License request: {result} (code {code}) {text}");
 
-        Module.dr(&wrapper);
+        Module.CMCPFLMNetClient_Destruct(&wrapper);
         return 0;
     }
 }

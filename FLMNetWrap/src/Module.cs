@@ -25,11 +25,11 @@ internal partial class Module
     public static extern unsafe ATL.IAtlStringMgr* AfxGetStringManager();
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern unsafe ATL.a* fo(ATL.a* thisRef, ushort* lpsz);
+    public static extern unsafe ATL.CStringT* CStringT_Assign(ATL.CStringT* thisRef, ushort* lpsz);
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SpecialName]
     [SuppressUnmanagedCodeSecurity]
-    public static extern unsafe ATL.c* fp(ATL.c* thisRef, ATL.IAtlStringMgr* pStringMgr);
+    public static extern unsafe ATL.CSimpleStringT* CSimpleStringT_Construct(ATL.CSimpleStringT* thisRef, ATL.IAtlStringMgr* pStringMgr);
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     public static extern unsafe int _DllMainCRTStartup(void* p1, uint p2, void* p3);
@@ -96,7 +96,7 @@ internal partial class Module
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SpecialName]
     [SuppressUnmanagedCodeSecurity]
-    public static extern unsafe ATL.a* fq(ATL.a* thisRef);
+    public static extern unsafe ATL.CStringT* CStringT_Construct(ATL.CStringT* thisRef);
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     public static extern unsafe int CompareStringA(uint Locale, uint dwCmpFlags, sbyte* lpString1, int cchCount1, sbyte* lpString2, int cchCount2);
@@ -107,14 +107,14 @@ internal partial class Module
     [SuppressUnmanagedCodeSecurity]
     public static extern unsafe int GetStringTypeExA(uint Locale, uint dwInfoType, sbyte* lpSrcStr, int cchSrc, ushort* lpCharType);
     [SpecialName]
-    public static unsafe CAnsiString* bz(CAnsiString* o, string sString)
+    public static unsafe CAnsiString* CAnsiString_Construct(CAnsiString* o, string sString)
     {
         IntPtr hglobalAnsi = Marshal.StringToHGlobalAnsi(sString);
         *(int*)o = (int)hglobalAnsi.ToPointer();
         return o;
     }
 
-    public static unsafe void ca(CAnsiString* o)
+    public static unsafe void CAnsiString_Destruct(CAnsiString* o)
     {
         uint num = (uint) (*((int*) o));
         if (num != 0)
@@ -125,7 +125,7 @@ internal partial class Module
         }
     }
 
-    public static unsafe void cb(CAnsiString* o)
+    public static unsafe void CAnsiString_Free(CAnsiString* o)
     {
         uint num = (uint) (*((int*) o));
         if (num != 0)
@@ -147,7 +147,7 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe CMObject* cf(CMObject* p, object o)
+    public static unsafe CMObject* CMObject_Construct(CMObject* p, object o)
     {
         GCHandle handle = GCHandle.Alloc(o);
         IntPtr ptr = (IntPtr) handle;
@@ -156,26 +156,26 @@ internal partial class Module
         return p;
     }
 
-    public static unsafe object cg(CMObject* o)
+    public static unsafe object CMObject_Target(CMObject* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
         return handle.Target;
     }
 
-    public static unsafe object ch(CMObject* o)
+    public static unsafe object CMObject_Dereference(CMObject* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
         return handle.Target;
     }
 
-    public static unsafe int ci(CMObject* o, CMObject* r)
+    public static unsafe int CMObject_NotEquals(CMObject* o, CMObject* r)
     {
-        return (cv(o, r) == 0) ? 1 : 0;
+        return (CMObject_Equals(o, r) == 0) ? 1 : 0;
     }
 
-    public static unsafe void cj(CMObject* o)
+    public static unsafe void CMObject_Destruct(CMObject* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
@@ -184,7 +184,7 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe CMException* ck(CMException* o)
+    public static unsafe CMException* CMException_Construct(CMException* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
         IntPtr ptr = (IntPtr) handle;
@@ -194,20 +194,20 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe CMException* ck(CMException* p, CMException* o)
+    public static unsafe CMException* CMException_Construct(CMException* p, CMException* o)
     {
-        de((j*) p, (j*) o);
+        GCRootObject_Construct((GCRootObject*) p, (GCRootObject*) o);
         return p;
     }
 
-    public static unsafe CMException* cl(CMException* o, CMException* r)
+    public static unsafe CMException* CMException_Assign(CMException* o, CMException* r)
     {
-        dg((j*) o, (j*) r);
+        GCRootObject_Assign((GCRootObject*) o, (GCRootObject*) r);
         return o;
     }
 
     [SpecialName]
-    public static unsafe CMException* ck(CMException* p, Exception o)
+    public static unsafe CMException* CMException_Construct(CMException* p, Exception o)
     {
         GCHandle handle = GCHandle.Alloc(o);
         IntPtr ptr = (IntPtr) handle;
@@ -216,21 +216,21 @@ internal partial class Module
         return p;
     }
 
-    public static unsafe Exception cm(CMException* o)
+    public static unsafe Exception CMException_Target(CMException* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
         return (Exception) handle.Target;
     }
 
-    public static unsafe Exception cn(CMException* o)
+    public static unsafe Exception CMException_Dereference(CMException* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
         return (Exception) handle.Target;
     }
 
-    public static unsafe CMException* cl(CMException* p, Exception o)
+    public static unsafe CMException* CMException_Assign(CMException* p, Exception o)
     {
         IntPtr ptr = new IntPtr(*((int*) p));
         GCHandle handle = (GCHandle) ptr;
@@ -238,7 +238,7 @@ internal partial class Module
         return p;
     }
 
-    public static unsafe void co(CMException* o)
+    public static unsafe void CMException_Destruct(CMException* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
@@ -247,7 +247,7 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe CMArgumentException* cp(CMArgumentException* o)
+    public static unsafe CMArgumentException* CMArgumentException_Construct(CMArgumentException* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
         IntPtr ptr = (IntPtr) handle;
@@ -257,20 +257,20 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe CMArgumentException* cp(CMArgumentException* p, CMArgumentException* o)
+    public static unsafe CMArgumentException* CMArgumentException_Construct(CMArgumentException* p, CMArgumentException* o)
     {
-        de((j*) p, (j*) o);
+        GCRootObject_Construct((GCRootObject*) p, (GCRootObject*) o);
         return p;
     }
 
-    public static unsafe CMArgumentException* cq(CMArgumentException* o, CMArgumentException* r)
+    public static unsafe CMArgumentException* CMArgumentException_Assign(CMArgumentException* o, CMArgumentException* r)
     {
-        dg((j*) o, (j*) r);
+        GCRootObject_Assign((GCRootObject*) o, (GCRootObject*) r);
         return o;
     }
 
     [SpecialName]
-    public static unsafe CMArgumentException* cp(CMArgumentException* p, ArgumentException o)
+    public static unsafe CMArgumentException* CMArgumentException_Construct(CMArgumentException* p, ArgumentException o)
     {
         GCHandle handle = GCHandle.Alloc(o);
         IntPtr ptr = (IntPtr) handle;
@@ -279,21 +279,21 @@ internal partial class Module
         return p;
     }
 
-    public static unsafe ArgumentException cr(CMArgumentException* o)
+    public static unsafe ArgumentException CMArgumentException_Target(CMArgumentException* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
         return (ArgumentException) handle.Target;
     }
 
-    public static unsafe ArgumentException cs(CMArgumentException* o)
+    public static unsafe ArgumentException CMArgumentException_Dereference(CMArgumentException* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
         return (ArgumentException) handle.Target;
     }
 
-    public static unsafe CMArgumentException* cq(CMArgumentException* p, ArgumentException o)
+    public static unsafe CMArgumentException* CMArgumentException_Assign(CMArgumentException* p, ArgumentException o)
     {
         IntPtr ptr = new IntPtr(*((int*) p));
         GCHandle handle = (GCHandle) ptr;
@@ -301,13 +301,13 @@ internal partial class Module
         return p;
     }
 
-    public static unsafe void ct(CMArgumentException* o)
+    public static unsafe void CMArgumentException_Destruct(CMArgumentException* o)
     {
-        co((CMException*) o);
+        CMException_Destruct((CMException*) o);
     }
 
     [SpecialName]
-    public static unsafe CMObject* cf(CMObject* o)
+    public static unsafe CMObject* CMObject_Construct(CMObject* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
         IntPtr ptr = (IntPtr) handle;
@@ -317,20 +317,20 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe CMObject* cf(CMObject* p, CMObject* o)
+    public static unsafe CMObject* CMObject_Construct(CMObject* p, CMObject* o)
     {
-        de((j*) p, (j*) o);
+        GCRootObject_Construct((GCRootObject*) p, (GCRootObject*) o);
         return p;
     }
 
-    public static unsafe CMObject* cu(CMObject* o, CMObject* r)
+    public static unsafe CMObject* CMObject_Assign(CMObject* o, CMObject* r)
     {
-        dg((j*) o, (j*) r);
+        GCRootObject_Assign((GCRootObject*) o, (GCRootObject*) r);
         return o;
     }
 
     [SpecialName]
-    public static unsafe int cv(CMObject* o, CMObject* r)
+    public static unsafe int CMObject_Equals(CMObject* o, CMObject* r)
     {
         IntPtr ptr = new IntPtr(*((int*) r));
         GCHandle handle = (GCHandle) ptr;
@@ -339,7 +339,7 @@ internal partial class Module
         return (handle2.Target.Equals(handle.Target) != false) ? 1 : 0;
     }
 
-    public static unsafe int cy(CMObject* o)
+    public static unsafe int CMObject_IsNull(CMObject* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
@@ -351,19 +351,19 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe std.f* dc(std.f* o, std.f* __unnamed000)
+    public static unsafe std.f* f_Assign(std.f* o, std.f* __unnamed000)
     {
         return o;
     }
 
     [SpecialName]
-    public static unsafe std.h* dd(std.h* o, std.h* __unnamed000)
+    public static unsafe std.h* h_Assign(std.h* o, std.h* __unnamed000)
     {
         return o;
     }
 
     [SpecialName]
-    public static unsafe j* de(j* o)
+    public static unsafe GCRootObject* GCRootObject_Construct(GCRootObject* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
         IntPtr ptr = (IntPtr) handle;
@@ -373,7 +373,7 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe j* de(j* o, object t)
+    public static unsafe GCRootObject* GCRootObject_Construct(GCRootObject* o, object t)
     {
         GCHandle handle = GCHandle.Alloc(t);
         IntPtr ptr = (IntPtr) handle;
@@ -383,7 +383,7 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe j* de(j* o, j* r)
+    public static unsafe GCRootObject* GCRootObject_Construct(GCRootObject* o, GCRootObject* r)
     {
         IntPtr ptr = new IntPtr(*((int*) r));
         GCHandle handle = (GCHandle) ptr;
@@ -394,7 +394,7 @@ internal partial class Module
         return o;
     }
 
-    public static unsafe void df(j* o)
+    public static unsafe void GCRootObject_Destruct(GCRootObject* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
@@ -402,7 +402,7 @@ internal partial class Module
         *((int*) o) = 0;
     }
 
-    public static unsafe j* dg(j* o, object t)
+    public static unsafe GCRootObject* GCRootObject_Assign(GCRootObject* o, object t)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
@@ -410,7 +410,7 @@ internal partial class Module
         return o;
     }
 
-    public static unsafe j* dg(j* o, j* r)
+    public static unsafe GCRootObject* GCRootObject_Assign(GCRootObject* o, GCRootObject* r)
     {
         IntPtr ptr = new IntPtr(*((int*) r));
         GCHandle handle = (GCHandle) ptr;
@@ -421,55 +421,55 @@ internal partial class Module
         return o;
     }
 
-    public static unsafe object dh(j* o)
+    public static unsafe object GCRootObject_Target(GCRootObject* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
         return handle.Target;
     }
 
-    public static unsafe ATL.IAtlStringMgr* dj()
+    public static unsafe ATL.IAtlStringMgr* GetDefaultStringManager()
     {
         return AfxGetStringManager();
     }
 
-    public static unsafe sbyte* dk(CAnsiString* o)
+    public static unsafe sbyte* CAnsiString_ToChars(CAnsiString* o)
     {
         return (sbyte*) *((int*) o);
     }
 
-    public static unsafe CFLMNetWrapInit* dl(CFLMNetWrapInit* o, CFLMNetWrapInit* p)
+    public static unsafe CFLMNetWrapInit* CFLMNetWrapInit_Assign(CFLMNetWrapInit* o, CFLMNetWrapInit* p)
     {
         return o;
     }
 
     [SpecialName]
-    public static unsafe CMCPFLMNetClient* dm(CMCPFLMNetClient* o, CMCPFLMNetClient* p)
+    public static unsafe CMCPFLMNetClient* CMCPFLMNetClient_Construct(CMCPFLMNetClient* o, CMCPFLMNetClient* p)
     {
-        dy((k*) o, (k*) p);
+        GCRootCPFLMNetClient_Construct((GCRootCPFLMNetClient*) o, (GCRootCPFLMNetClient*) p);
         return o;
     }
 
-    public static unsafe CMCPFLMNetClient* dn(CMCPFLMNetClient* o, CMCPFLMNetClient* p)
+    public static unsafe CMCPFLMNetClient* CMCPFLMNetClient_Assign(CMCPFLMNetClient* o, CMCPFLMNetClient* p)
     {
-        ea((k*) o, (k*) p);
+        GCRootCPFLMNetClient_Assign((GCRootCPFLMNetClient*) o, (GCRootCPFLMNetClient*) p);
         return o;
     }
 
     [SpecialName]
-    public static unsafe CFLMNetWrapInit* dp(CFLMNetWrapInit* o)
+    public static unsafe CFLMNetWrapInit* CFLMNetWrapInit_Construct(CFLMNetWrapInit* o)
     {
         __crt_dll_initialize();
         return o;
     }
 
-    public static unsafe void dq(CFLMNetWrapInit* o)
+    public static unsafe void CFLMNetWrapInit_Destruct(CFLMNetWrapInit* o)
     {
         __crt_dll_terminate();
     }
 
     [SpecialName]
-    public static unsafe CMCPFLMNetClient* dm(CMCPFLMNetClient* o)
+    public static unsafe CMCPFLMNetClient* CMCPFLMNetClient_Construct(CMCPFLMNetClient* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
         IntPtr ptr = (IntPtr) handle;
@@ -478,7 +478,7 @@ internal partial class Module
         return o;
     }
 
-    public static unsafe void dr(CMCPFLMNetClient* o)
+    public static unsafe void CMCPFLMNetClient_Destruct(CMCPFLMNetClient* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
@@ -486,7 +486,7 @@ internal partial class Module
         *((int*) o) = 0;
     }
 
-    public static unsafe int dx(CMCPFLMNetClient* o)
+    public static unsafe int CMCPFLMNetClient_CollectGarbage(CMCPFLMNetClient* o)
     {
         GC.Collect();
         GC.WaitForPendingFinalizers();
@@ -494,7 +494,7 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe k* dy(k* o, PFLMNetClient.CPFLMNetClient t)
+    public static unsafe GCRootCPFLMNetClient* GCRootCPFLMNetClient_Construct(GCRootCPFLMNetClient* o, PFLMNetClient.CPFLMNetClient t)
     {
         GCHandle handle = GCHandle.Alloc(t);
         IntPtr ptr = (IntPtr) handle;
@@ -504,7 +504,7 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe k* dy(k* o, k* r)
+    public static unsafe GCRootCPFLMNetClient* GCRootCPFLMNetClient_Construct(GCRootCPFLMNetClient* o, GCRootCPFLMNetClient* r)
     {
         IntPtr ptr = new IntPtr(*((int*) r));
         GCHandle handle = (GCHandle) ptr;
@@ -515,7 +515,7 @@ internal partial class Module
         return o;
     }
 
-    public static unsafe void dz(k* o)
+    public static unsafe void GCRootCPFLMNetClient_Destruct(GCRootCPFLMNetClient* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
@@ -523,7 +523,7 @@ internal partial class Module
         *((int*) o) = 0;
     }
 
-    public static unsafe k* ea(k* o, PFLMNetClient.CPFLMNetClient t)
+    public static unsafe GCRootCPFLMNetClient* GCRootCPFLMNetClient_Assign(GCRootCPFLMNetClient* o, PFLMNetClient.CPFLMNetClient t)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
@@ -531,7 +531,7 @@ internal partial class Module
         return o;
     }
 
-    public static unsafe k* ea(k* o, k* r)
+    public static unsafe GCRootCPFLMNetClient* GCRootCPFLMNetClient_Assign(GCRootCPFLMNetClient* o, GCRootCPFLMNetClient* r)
     {
         IntPtr ptr = new IntPtr(*((int*) r));
         GCHandle handle = (GCHandle) ptr;
@@ -542,14 +542,14 @@ internal partial class Module
         return o;
     }
 
-    public static unsafe PFLMNetClient.CPFLMNetClient eb(k* o)
+    public static unsafe PFLMNetClient.CPFLMNetClient GCRootCPFLMNetClient_Target(GCRootCPFLMNetClient* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
         return (PFLMNetClient.CPFLMNetClient) handle.Target;
     }
 
-    public static unsafe PFLMNetClient.CPFLMNetClient ec(k* o)
+    public static unsafe PFLMNetClient.CPFLMNetClient GCRootCPFLMNetClient_Dereference(GCRootCPFLMNetClient* o)
     {
         IntPtr ptr = new IntPtr(*((int*) o));
         GCHandle handle = (GCHandle) ptr;
@@ -561,17 +561,17 @@ internal partial class Module
         return (sbyte*) _mbsnbcpy((byte*) _s1, (byte*) _s2, _n);
     }
 
-    public static unsafe void* ed(uint nBytes)
+    public static unsafe void* CCRTAllocator_Allocate(uint nBytes)
     {
         return malloc(nBytes);
     }
 
-    public static unsafe void ee(void* p)
+    public static unsafe void CCRTAllocator_Free(void* p)
     {
         free(p);
     }
 
-    public static void eh(int hr)
+    public static void AtlThrow(int hr)
     {
         if (hr == unchecked((int) 0x8007000E))
         {
@@ -580,7 +580,7 @@ internal partial class Module
         AfxThrowOleException(hr);
     }
 
-    public static void ei()
+    public static void AtlThrowLastWin32()
     {
         uint lastError = GetLastError();
         uint hr;
@@ -594,17 +594,17 @@ internal partial class Module
         {
             num2ua = (lastError & 0xFFFF) | 0x80070000;
         }
-        eh((int) num2ua);
+        AtlThrow((int) num2ua);
     }
 
-    public static unsafe void ej(void** ppThunk, void* pfnWin9x, void* pfnNT)
+    public static unsafe void InitializeThunk(void** ppThunk, void* pfnWin9x, void* pfnNT)
     {
-        if ((au & 1) == 0)
+        if ((thunkVersionChecked & 1) == 0)
         {
-            au = au | 1;
-            at = ((GetVersion() >> 31) & 1) != 0;
+            thunkVersionChecked = thunkVersionChecked | 1;
+            isWin9x = ((GetVersion() >> 31) & 1) != 0;
         }
-        if (at)
+        if (isWin9x)
         {
             InterlockedExchange((int*) ppThunk, (int) pfnWin9x);
         }
@@ -615,35 +615,35 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe ATL.CFileTimeSpan* ew(ATL.CFileTimeSpan* o, ATL.CFileTimeSpan* span)
+    public static unsafe ATL.CFileTimeSpan* CFileTimeSpan_Construct(ATL.CFileTimeSpan* o, ATL.CFileTimeSpan* span)
     {
         *((long*) o) = *((long*) span);
         return o;
     }
 
     [SpecialName]
-    public static unsafe CArchive* ex(CArchive* o, CArchive* arSrc)
+    public static unsafe CArchive* CArchive_Construct(CArchive* o, CArchive* arSrc)
     {
-        fq((ATL.a*) ((byte*) o + 20));
+        CStringT_Construct((ATL.CStringT*) ((byte*) o + 20));
         return o;
     }
 
     [SpecialName]
-    public static unsafe CDumpContext* ey(CDumpContext* o, CDumpContext* dcSrc)
+    public static unsafe CDumpContext* CDumpContext_Construct(CDumpContext* o, CDumpContext* dcSrc)
     {
         return o;
     }
 
     [SpecialName]
-    public static unsafe ATL._ATL_SAFE_ALLOCA_IMPL.w* ez(ATL._ATL_SAFE_ALLOCA_IMPL.w* o)
+    public static unsafe ATL._ATL_SAFE_ALLOCA_IMPL.CAtlSafeAllocBufferManager* CAtlSafeAllocBufferManager_Construct(ATL._ATL_SAFE_ALLOCA_IMPL.CAtlSafeAllocBufferManager* o)
     {
         *((int*) o) = 0;
         return o;
     }
 
-    public static unsafe void* fa(ATL._ATL_SAFE_ALLOCA_IMPL.w* o, uint nRequestedSize)
+    public static unsafe void* CAtlSafeAllocBufferManager_Allocate(ATL._ATL_SAFE_ALLOCA_IMPL.CAtlSafeAllocBufferManager* o, uint nRequestedSize)
     {
-        ATL._ATL_SAFE_ALLOCA_IMPL.w.CAtlSafeAllocBufferNode* ptr = (ATL._ATL_SAFE_ALLOCA_IMPL.w.CAtlSafeAllocBufferNode*) malloc(nRequestedSize + 8);
+        ATL._ATL_SAFE_ALLOCA_IMPL.CAtlSafeAllocBufferManager.CAtlSafeAllocBufferNode* ptr = (ATL._ATL_SAFE_ALLOCA_IMPL.CAtlSafeAllocBufferManager.CAtlSafeAllocBufferNode*) malloc(nRequestedSize + 8);
         if (ptr == null)
         {
             return null;
@@ -654,30 +654,30 @@ internal partial class Module
     }
 
     [SpecialName]
-    public static unsafe ATL.y* fc(ATL.y* o)
+    public static unsafe ATL.CTempBuffer* CTempBuffer_Construct(ATL.CTempBuffer* o)
     {
         *((int*) o) = 0;
         return o;
     }
 
-    public static unsafe void fd(ATL.y* o)
+    public static unsafe void CTempBuffer_Destruct(ATL.CTempBuffer* o)
     {
         if (*((int*) o) != (int) ((byte*) o + 4))
         {
-            fk(o);
+            CTempBuffer_FreeHeap(o);
         }
     }
 
-    public static unsafe sbyte* fe(ATL.y* o)
+    public static unsafe sbyte* CTempBuffer_ToChars(ATL.CTempBuffer* o)
     {
         return (sbyte*) *((int*) o);
     }
 
-    public static unsafe sbyte* ff(ATL.y* o, uint nElements)
+    public static unsafe sbyte* CTempBuffer_Allocate(ATL.CTempBuffer* o, uint nElements)
     {
         if (nElements > 0x80)
         {
-            fn(o, nElements);
+            CTempBuffer_AllocateHeap(o, nElements);
         }
         else
         {
@@ -686,7 +686,7 @@ internal partial class Module
         return (sbyte*) *((int*) o);
     }
 
-    public static unsafe void fh(ATL.x* o)
+    public static unsafe void CW2AEX_Destruct(ATL.CW2AEX* o)
     {
         uint num = (uint) (*((int*) o));
         if ((int) num != (int) ((byte*) o + 4))
@@ -695,16 +695,16 @@ internal partial class Module
         }
     }
 
-    public static unsafe sbyte* fi(ATL.x* o)
+    public static unsafe sbyte* CW2AEX_ToChars(ATL.CW2AEX* o)
     {
         return (sbyte*) *((int*) o);
     }
 
-    public static unsafe sbyte* fj(ATL.y* o, uint nBytes)
+    public static unsafe sbyte* CTempBuffer_AllocateBytes(ATL.CTempBuffer* o, uint nBytes)
     {
         if (nBytes > 0x80)
         {
-            fn(o, nBytes);
+            CTempBuffer_AllocateHeap(o, nBytes);
         }
         else
         {
@@ -713,12 +713,12 @@ internal partial class Module
         return (sbyte*) *((int*) o);
     }
 
-    public static unsafe void fk(ATL.y* o)
+    public static unsafe void CTempBuffer_FreeHeap(ATL.CTempBuffer* o)
     {
         free((void*) *((int*) o));
     }
 
-    public static unsafe void fl(ATL.x* o, ushort* psz, uint nCodePage)
+    public static unsafe void CW2AEX_Init(ATL.CW2AEX* o, ushort* psz, uint nCodePage)
     {
         if (psz == null)
         {
@@ -734,27 +734,27 @@ internal partial class Module
                 *((int*) o) = num4;
                 if (num4 == 0)
                 {
-                    eh(unchecked((int) 0x8007000E));
+                    AtlThrow(unchecked((int) 0x8007000E));
                 }
             }
             if (WideCharToMultiByte(nCodePage, 0, psz, num2, (sbyte*) *((int*) o), num3, null, (int*) 0) == 0)
             {
-                ei();
+                AtlThrowLastWin32();
             }
         }
     }
 
-    public static unsafe void* fm(ATL._ATL_SAFE_ALLOCA_IMPL.w.CAtlSafeAllocBufferNode* o)
+    public static unsafe void* CAtlSafeAllocBufferNode_GetData(ATL._ATL_SAFE_ALLOCA_IMPL.CAtlSafeAllocBufferManager.CAtlSafeAllocBufferNode* o)
     {
         return (void*) ((byte*) o + 8);
     }
 
-    public static unsafe void fn(ATL.y* o, uint nBytes)
+    public static unsafe void CTempBuffer_AllocateHeap(ATL.CTempBuffer* o, uint nBytes)
     {
         sbyte* ptr = (sbyte*) malloc(nBytes);
         if (ptr == null)
         {
-            eh(unchecked((int) 0x8007000E));
+            AtlThrow(unchecked((int) 0x8007000E));
         }
         *((int*) o) = (int) ptr;
     }

@@ -37,13 +37,13 @@ internal struct CMCPFLMNetClient
 
 [StructLayout(LayoutKind.Sequential, Size = 4)]
 [NativeCppClass]
-internal struct j
+internal struct GCRootObject
 {
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 4)]
 [NativeCppClass]
-internal struct k
+internal struct GCRootCPFLMNetClient
 {
 }
 
@@ -87,13 +87,13 @@ namespace ATL
 
     [StructLayout(LayoutKind.Sequential, Size = 4)]
     [NativeCppClass]
-    internal struct a
+    internal struct CStringT
     {
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 4)]
     [NativeCppClass]
-    internal struct c
+    internal struct CSimpleStringT
     {
     }
 
@@ -105,13 +105,13 @@ namespace ATL
 
     [StructLayout(LayoutKind.Sequential, Size = 132)]
     [NativeCppClass]
-    internal struct x
+    internal struct CW2AEX
     {
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 132)]
     [NativeCppClass]
-    internal struct y
+    internal struct CTempBuffer
     {
     }
 
@@ -119,7 +119,7 @@ namespace ATL
     {
         [StructLayout(LayoutKind.Sequential, Size = 4)]
         [NativeCppClass]
-        internal struct w
+        internal struct CAtlSafeAllocBufferManager
         {
             [StructLayout(LayoutKind.Sequential, Size = 8)]
             [NativeCppClass]
@@ -147,8 +147,8 @@ namespace std
 
 internal partial class Module
 {
-    public static uint au;
-    public static bool at;
+    public static uint thunkVersionChecked;
+    public static bool isWin9x;
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]

@@ -9,42 +9,42 @@ public unsafe class ModuleTests
         var client = new CPFLMNetClient("127.0.0.1", 4100, 10);
         CMCPFLMNetClient held, copy, assigned;
 
-        Module.dm(&held);
-        Module.ea((k*) &held, client);
-        Assert.Same(client, Module.ec((k*) &held));
+        Module.CMCPFLMNetClient_Construct(&held);
+        Module.GCRootCPFLMNetClient_Assign((GCRootCPFLMNetClient*) &held, client);
+        Assert.Same(client, Module.GCRootCPFLMNetClient_Dereference((GCRootCPFLMNetClient*) &held));
 
-        Module.dm(&copy, &held);
-        Assert.Same(client, Module.eb((k*) &copy));
+        Module.CMCPFLMNetClient_Construct(&copy, &held);
+        Assert.Same(client, Module.GCRootCPFLMNetClient_Target((GCRootCPFLMNetClient*) &copy));
 
-        Module.dm(&assigned);
-        Module.dn(&assigned, &held);
-        Assert.Same(client, Module.ec((k*) &assigned));
+        Module.CMCPFLMNetClient_Construct(&assigned);
+        Module.CMCPFLMNetClient_Assign(&assigned, &held);
+        Assert.Same(client, Module.GCRootCPFLMNetClient_Dereference((GCRootCPFLMNetClient*) &assigned));
 
-        Module.dr(&held);
+        Module.CMCPFLMNetClient_Destruct(&held);
         Assert.Equal(0, *(int*) &held);
-        Module.dr(&copy);
-        Module.dr(&assigned);
+        Module.CMCPFLMNetClient_Destruct(&copy);
+        Module.CMCPFLMNetClient_Destruct(&assigned);
     }
 
     [Fact]
     public void ObjectHandlesCompareByTheirTargetsAndTellANullTarget()
     {
         CMObject first, equal, other, empty;
-        Module.cf(&first, 7);
-        Module.cf(&equal, 7);
-        Module.cf(&other, 8);
-        Module.cf(&empty);
+        Module.CMObject_Construct(&first, 7);
+        Module.CMObject_Construct(&equal, 7);
+        Module.CMObject_Construct(&other, 8);
+        Module.CMObject_Construct(&empty);
 
-        Assert.Equal(1, Module.cv(&first, &equal));
-        Assert.Equal(0, Module.ci(&first, &equal));
-        Assert.Equal(0, Module.cv(&first, &other));
-        Assert.Equal(1, Module.ci(&first, &other));
-        Assert.Equal(1, Module.cy(&empty));
-        Assert.Equal(0, Module.cy(&first));
+        Assert.Equal(1, Module.CMObject_Equals(&first, &equal));
+        Assert.Equal(0, Module.CMObject_NotEquals(&first, &equal));
+        Assert.Equal(0, Module.CMObject_Equals(&first, &other));
+        Assert.Equal(1, Module.CMObject_NotEquals(&first, &other));
+        Assert.Equal(1, Module.CMObject_IsNull(&empty));
+        Assert.Equal(0, Module.CMObject_IsNull(&first));
 
-        Module.cj(&first);
-        Module.cj(&equal);
-        Module.cj(&other);
-        Module.cj(&empty);
+        Module.CMObject_Destruct(&first);
+        Module.CMObject_Destruct(&equal);
+        Module.CMObject_Destruct(&other);
+        Module.CMObject_Destruct(&empty);
     }
 }
