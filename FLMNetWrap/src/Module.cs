@@ -119,8 +119,7 @@ internal partial class Module
         uint num = (uint) (*((int*) o));
         if (num != 0)
         {
-            IntPtr ptr = new IntPtr(num);
-            Marshal.FreeHGlobal(ptr);
+            Marshal.FreeHGlobal(new IntPtr(num));
             *((int*) o) = 0;
         }
     }
@@ -130,8 +129,7 @@ internal partial class Module
         uint num = (uint) (*((int*) o));
         if (num != 0)
         {
-            IntPtr ptr = new IntPtr(num);
-            Marshal.FreeHGlobal(ptr);
+            Marshal.FreeHGlobal(new IntPtr(num));
             *((int*) o) = 0;
         }
     }
@@ -150,23 +148,19 @@ internal partial class Module
     public static unsafe CMObject* CMObject_Construct(CMObject* p, object o)
     {
         GCHandle handle = GCHandle.Alloc(o);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) p) = num;
+        *((int*) p) = (int) (IntPtr) handle;
         return p;
     }
 
     public static unsafe object CMObject_Target(CMObject* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         return handle.Target;
     }
 
     public static unsafe object CMObject_Dereference(CMObject* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         return handle.Target;
     }
 
@@ -177,8 +171,7 @@ internal partial class Module
 
     public static unsafe void CMObject_Destruct(CMObject* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         handle.Free();
         *((int*) o) = 0;
     }
@@ -187,9 +180,7 @@ internal partial class Module
     public static unsafe CMException* CMException_Construct(CMException* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) o) = num;
+        *((int*) o) = (int) (IntPtr) handle;
         return o;
     }
 
@@ -210,38 +201,32 @@ internal partial class Module
     public static unsafe CMException* CMException_Construct(CMException* p, Exception o)
     {
         GCHandle handle = GCHandle.Alloc(o);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) p) = num;
+        *((int*) p) = (int) (IntPtr) handle;
         return p;
     }
 
     public static unsafe Exception CMException_Target(CMException* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         return (Exception) handle.Target;
     }
 
     public static unsafe Exception CMException_Dereference(CMException* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         return (Exception) handle.Target;
     }
 
     public static unsafe CMException* CMException_Assign(CMException* p, Exception o)
     {
-        IntPtr ptr = new IntPtr(*((int*) p));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) p)));
         handle.Target = o;
         return p;
     }
 
     public static unsafe void CMException_Destruct(CMException* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         handle.Free();
         *((int*) o) = 0;
     }
@@ -250,9 +235,7 @@ internal partial class Module
     public static unsafe CMArgumentException* CMArgumentException_Construct(CMArgumentException* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) o) = num;
+        *((int*) o) = (int) (IntPtr) handle;
         return o;
     }
 
@@ -273,30 +256,25 @@ internal partial class Module
     public static unsafe CMArgumentException* CMArgumentException_Construct(CMArgumentException* p, ArgumentException o)
     {
         GCHandle handle = GCHandle.Alloc(o);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) p) = num;
+        *((int*) p) = (int) (IntPtr) handle;
         return p;
     }
 
     public static unsafe ArgumentException CMArgumentException_Target(CMArgumentException* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         return (ArgumentException) handle.Target;
     }
 
     public static unsafe ArgumentException CMArgumentException_Dereference(CMArgumentException* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         return (ArgumentException) handle.Target;
     }
 
     public static unsafe CMArgumentException* CMArgumentException_Assign(CMArgumentException* p, ArgumentException o)
     {
-        IntPtr ptr = new IntPtr(*((int*) p));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) p)));
         handle.Target = o;
         return p;
     }
@@ -310,9 +288,7 @@ internal partial class Module
     public static unsafe CMObject* CMObject_Construct(CMObject* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) o) = num;
+        *((int*) o) = (int) (IntPtr) handle;
         return o;
     }
 
@@ -332,17 +308,14 @@ internal partial class Module
     [SpecialName]
     public static unsafe int CMObject_Equals(CMObject* o, CMObject* r)
     {
-        IntPtr ptr = new IntPtr(*((int*) r));
-        GCHandle handle = (GCHandle) ptr;
-        IntPtr ptr2 = new IntPtr(*((int*) o));
-        GCHandle handle2 = (GCHandle) ptr2;
-        return (handle2.Target.Equals(handle.Target) != false) ? 1 : 0;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) r)));
+        GCHandle handle2 = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
+        return handle2.Target.Equals(handle.Target) ? 1 : 0;
     }
 
     public static unsafe int CMObject_IsNull(CMObject* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         if (handle.Target != null)
         {
             return 0;
@@ -366,9 +339,7 @@ internal partial class Module
     public static unsafe GCRootObject* GCRootObject_Construct(GCRootObject* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) o) = num;
+        *((int*) o) = (int) (IntPtr) handle;
         return o;
     }
 
@@ -376,55 +347,45 @@ internal partial class Module
     public static unsafe GCRootObject* GCRootObject_Construct(GCRootObject* o, object t)
     {
         GCHandle handle = GCHandle.Alloc(t);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) o) = num;
+        *((int*) o) = (int) (IntPtr) handle;
         return o;
     }
 
     [SpecialName]
     public static unsafe GCRootObject* GCRootObject_Construct(GCRootObject* o, GCRootObject* r)
     {
-        IntPtr ptr = new IntPtr(*((int*) r));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) r)));
         GCHandle handle2 = GCHandle.Alloc(handle.Target);
-        IntPtr ptr3 = (IntPtr) handle2;
-        int num = (int) ptr3;
-        *((int*) o) = num;
+        *((int*) o) = (int) (IntPtr) handle2;
         return o;
     }
 
     public static unsafe void GCRootObject_Destruct(GCRootObject* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         handle.Free();
         *((int*) o) = 0;
     }
 
     public static unsafe GCRootObject* GCRootObject_Assign(GCRootObject* o, object t)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         handle.Target = t;
         return o;
     }
 
     public static unsafe GCRootObject* GCRootObject_Assign(GCRootObject* o, GCRootObject* r)
     {
-        IntPtr ptr = new IntPtr(*((int*) r));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) r)));
         object obj2 = handle.Target;
-        IntPtr ptr2 = new IntPtr(*((int*) o));
-        GCHandle handle2 = (GCHandle) ptr2;
+        GCHandle handle2 = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         handle2.Target = obj2;
         return o;
     }
 
     public static unsafe object GCRootObject_Target(GCRootObject* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         return handle.Target;
     }
 
@@ -472,16 +433,13 @@ internal partial class Module
     public static unsafe CMCPFLMNetClient* CMCPFLMNetClient_Construct(CMCPFLMNetClient* o)
     {
         GCHandle handle = GCHandle.Alloc(null);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) o) = num;
+        *((int*) o) = (int) (IntPtr) handle;
         return o;
     }
 
     public static unsafe void CMCPFLMNetClient_Destruct(CMCPFLMNetClient* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         handle.Free();
         *((int*) o) = 0;
     }
@@ -497,62 +455,51 @@ internal partial class Module
     public static unsafe GCRootCPFLMNetClient* GCRootCPFLMNetClient_Construct(GCRootCPFLMNetClient* o, PFLMNetClient.CPFLMNetClient t)
     {
         GCHandle handle = GCHandle.Alloc(t);
-        IntPtr ptr = (IntPtr) handle;
-        int num = (int) ptr;
-        *((int*) o) = num;
+        *((int*) o) = (int) (IntPtr) handle;
         return o;
     }
 
     [SpecialName]
     public static unsafe GCRootCPFLMNetClient* GCRootCPFLMNetClient_Construct(GCRootCPFLMNetClient* o, GCRootCPFLMNetClient* r)
     {
-        IntPtr ptr = new IntPtr(*((int*) r));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) r)));
         GCHandle handle2 = GCHandle.Alloc(handle.Target);
-        IntPtr ptr3 = (IntPtr) handle2;
-        int num = (int) ptr3;
-        *((int*) o) = num;
+        *((int*) o) = (int) (IntPtr) handle2;
         return o;
     }
 
     public static unsafe void GCRootCPFLMNetClient_Destruct(GCRootCPFLMNetClient* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         handle.Free();
         *((int*) o) = 0;
     }
 
     public static unsafe GCRootCPFLMNetClient* GCRootCPFLMNetClient_Assign(GCRootCPFLMNetClient* o, PFLMNetClient.CPFLMNetClient t)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         handle.Target = t;
         return o;
     }
 
     public static unsafe GCRootCPFLMNetClient* GCRootCPFLMNetClient_Assign(GCRootCPFLMNetClient* o, GCRootCPFLMNetClient* r)
     {
-        IntPtr ptr = new IntPtr(*((int*) r));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) r)));
         PFLMNetClient.CPFLMNetClient target = (PFLMNetClient.CPFLMNetClient) handle.Target;
-        IntPtr ptr2 = new IntPtr(*((int*) o));
-        GCHandle handle2 = (GCHandle) ptr2;
+        GCHandle handle2 = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         handle2.Target = target;
         return o;
     }
 
     public static unsafe PFLMNetClient.CPFLMNetClient GCRootCPFLMNetClient_Target(GCRootCPFLMNetClient* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         return (PFLMNetClient.CPFLMNetClient) handle.Target;
     }
 
     public static unsafe PFLMNetClient.CPFLMNetClient GCRootCPFLMNetClient_Dereference(GCRootCPFLMNetClient* o)
     {
-        IntPtr ptr = new IntPtr(*((int*) o));
-        GCHandle handle = (GCHandle) ptr;
+        GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*((int*) o)));
         return (PFLMNetClient.CPFLMNetClient) handle.Target;
     }
 
@@ -584,17 +531,15 @@ internal partial class Module
     {
         uint lastError = GetLastError();
         uint hr;
-        uint num2ua;
         if ((int) lastError <= 0)
         {
             hr = lastError;
-            num2ua = hr;
         }
         else
         {
-            num2ua = (lastError & 0xFFFF) | 0x80070000;
+            hr = (lastError & 0xFFFF) | 0x80070000;
         }
-        AtlThrow((int) num2ua);
+        AtlThrow((int) hr);
     }
 
     public static unsafe void InitializeThunk(void** ppThunk, void* pfnWin9x, void* pfnNT)
